@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Net
 
-<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
 Partial Public Class frmPaaikkuna
     Inherits System.Windows.Forms.Form
 

@@ -3,7 +3,7 @@ Imports System.Net.Http.Headers
 Imports System.IO
 Imports System.IO.Compression
 
-Class frmPaaikkuna
+Partial Class frmPaaikkuna
     Public Structure typeIDt    'API transferID -tiedot
         Public transferKey As String
         Public transferId As String
@@ -157,13 +157,9 @@ Class frmPaaikkuna
     Sub TaytaLstYritykset(Optional optista As String = "")
         lstYtunnus.Items.Clear()
         Dim tiedostot() As String = System.IO.Directory.GetFiles(AinHakesto(), "*.idt")
-        Dim j As String = AinHakesto()
-        Dim hakemistonPituus As Integer = j.Length
         For Each sFileName As String In tiedostot
-            ' Cuts the directory off the full path. This only works if every returned path starts
-            ' with the exact AinHakesto() string, which the .idt paths built in LueTransferKey
-            ' also take for granted.
-            Dim f As String = sFileName.Substring(hakemistonPituus)
+            ' The file's name without its folder, whatever separator the folder ends with.
+            Dim f As String = Path.GetFileName(sFileName)
             ' Test and production files share one directory, and the "testi-" prefix marks test
             ' files. Only files of the current environment (gTesti) are listed.
             If (f.StartsWith("testi-") And gTesti) Or (Not f.StartsWith("testi-") And Not gTesti) Then

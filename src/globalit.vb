@@ -129,7 +129,7 @@ kaa:
     ''' every call, and the returned path ends with "\".
     ''' </summary>
     Public Function AinHakesto() As String ' Juuri tuotannon loppupää, myös testauksessa samanlainen?
-        Dim s_aina As String = Application.StartupPath.Substring(0, 1) & ":\asteriax\"
+        Dim s_aina As String = Path.GetPathRoot(Application.StartupPath) & "asteriax\"
 
         If Not Directory.Exists(s_aina) Then Directory.CreateDirectory(s_aina)
         If Not Directory.Exists(s_aina & "testi\") Then Directory.CreateDirectory(s_aina & "testi\")
