@@ -267,9 +267,9 @@ Partial Public Class frmPaaikkuna
 
         Dim urlSaldo As String
         If gTesti Then
-            urlSaldo = "https://test-api.apix.fi/saldo" & "?id=" & tunnus
+            urlSaldo = My.Settings.ApixTestiApi & "/saldo" & "?id=" & tunnus
         Else
-            urlSaldo = "https://api.apix.fi/saldo" & "?id=" & tunnus
+            urlSaldo = My.Settings.ApixApi & "/saldo" & "?id=" & tunnus
         End If
 
         Dim client As System.Net.Http.HttpClient = New System.Net.Http.HttpClient()
@@ -438,14 +438,14 @@ Partial Public Class frmPaaikkuna
 
         Dim urlTransferID As String
         If gTesti Then
-            urlTransferID = "https://test-api.apix.fi/app-transferID" _
+            urlTransferID = My.Settings.ApixTestiApi & "/app-transferID" _
                         & "?id=" & tunnus _
                         & "&idq=" & idq _
                         & "&uid=" & appID _
                         & "&ts=" & _timeStampStringi _
                         & "&d=SHA-256:" & digestString
         Else
-            urlTransferID = "https://api.apix.fi/app-transferID" _
+            urlTransferID = My.Settings.ApixApi & "/app-transferID" _
                         & "?id=" & tunnus _
                         & "&idq=" & idq _
                         & "&uid=" & appID _
@@ -664,9 +664,9 @@ Partial Public Class frmPaaikkuna
 
         Dim urlSendInvoice As String
         If gTesti Then
-            urlSendInvoice = "https://test-api.apix.fi/invoices?soft=Taldania&ver=" & versionumero & "&TraID=" & siirtotunnus & "&t=" & _timeStampStringi & "&d=SHA-256:" & hashoitu_teksti
+            urlSendInvoice = My.Settings.ApixTestiApi & "/invoices?soft=Taldania&ver=" & versionumero & "&TraID=" & siirtotunnus & "&t=" & _timeStampStringi & "&d=SHA-256:" & hashoitu_teksti
         Else
-            urlSendInvoice = "https://api.apix.fi/invoices?soft=Taldania&ver=" & versionumero & "&TraID=" & siirtotunnus & "&t=" & _timeStampStringi & "&d=SHA-256:" & hashoitu_teksti
+            urlSendInvoice = My.Settings.ApixApi & "/invoices?soft=Taldania&ver=" & versionumero & "&TraID=" & siirtotunnus & "&t=" & _timeStampStringi & "&d=SHA-256:" & hashoitu_teksti
         End If
 
         Dim requestSendInvoice As System.Net.HttpWebRequest = System.Net.WebRequest.Create(urlSendInvoice)
@@ -890,12 +890,12 @@ Partial Public Class frmPaaikkuna
 
         Dim urlNoudettuRajattu As String
         If gTesti Then
-            urlNoudettuRajattu = "https://test-terminal.apix.fi/list2" _
+            urlNoudettuRajattu = My.Settings.ApixTestiTerminal & "/list2" _
                 & "?TraID=" & siirtotunnus _
                 & "&t=" & _timeStampStringi _
                 & "&d=SHA-256:" & digestString
         Else
-            urlNoudettuRajattu = "https://terminal.apix.fi/list2" _
+            urlNoudettuRajattu = My.Settings.ApixTerminal & "/list2" _
                 & "?TraID=" & siirtotunnus _
                 & "&t=" & _timeStampStringi _
                 & "&d=SHA-256:" & digestString
@@ -993,12 +993,12 @@ Partial Public Class frmPaaikkuna
                             digestString = globalit.Bytes_To_Hex(hash)
 
                             If gTesti Then
-                                urlNoudettuRajattu = "https://test-terminal.apix.fi/download" _
+                                urlNoudettuRajattu = My.Settings.ApixTestiTerminal & "/download" _
                                     & "?SID=" & _id _
                                     & "&t=" & _timeStampStringi _
                                     & "&d=SHA-256:" & digestString
                             Else
-                                urlNoudettuRajattu = "https://terminal.apix.fi/download" _
+                                urlNoudettuRajattu = My.Settings.ApixTerminal & "/download" _
                                     & "?SID=" & _id _
                                     & "&t=" & _timeStampStringi _
                                     & "&d=SHA-256:" & digestString

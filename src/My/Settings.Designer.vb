@@ -39,6 +39,42 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://api.apix.fi")>  _
+        Public ReadOnly Property ApixApi() As String
+            Get
+                Return CType(Me("ApixApi"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://test-api.apix.fi")>  _
+        Public ReadOnly Property ApixTestiApi() As String
+            Get
+                Return CType(Me("ApixTestiApi"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://terminal.apix.fi")>  _
+        Public ReadOnly Property ApixTerminal() As String
+            Get
+                Return CType(Me("ApixTerminal"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://test-terminal.apix.fi")>  _
+        Public ReadOnly Property ApixTestiTerminal() As String
+            Get
+                Return CType(Me("ApixTestiTerminal"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 
