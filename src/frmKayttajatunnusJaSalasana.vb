@@ -2,9 +2,9 @@ Public Class frmKayttajatunnusJaSalasana
 
     Private Sub cmdOK_Click(sender As Object, e As EventArgs) Handles cmdOK.Click
         gPeruuta = False
-        ' Hide, not Close, keeps the form and its text boxes alive so the caller can still read
-        ' the entered values.
-        Me.Hide()
+        ' Ends the dialog without disposing the form, so the caller can still read the entered
+        ' values; Hide would leave the main window disabled under Mono.
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub cmdPeruuta_Click(sender As Object, e As EventArgs) Handles cmdPeruuta.Click

@@ -2,8 +2,9 @@ Public Class frmNoutorajaus
 
    Private Sub cmdOK_Click(sender As Object, e As EventArgs) Handles cmdOK.Click
       gPeruuta = False
-      ' Hide, not Close, keeps the form and its choices for the caller.
-      Hide()
+      ' Ends the dialog without disposing the form, which keeps its choices for the caller; Hide
+      ' would leave the main window disabled under Mono.
+      DialogResult = DialogResult.OK
    End Sub
 
    Private Sub cmdPeruuta_Click(sender As Object, e As EventArgs) Handles cmdPeruuta.Click

@@ -248,7 +248,7 @@ Partial Public Class frmPaaikkuna
         End If
     End Sub
 
-    Private Async Sub cmdApixSaldo_Click(sender As Object, e As EventArgs)
+    Private Async Sub cmdApixSaldo_Click(sender As Object, e As EventArgs) Handles cmdKatsoPostimerkkisaldo.Click
         If lstYtunnus.Text.Trim = "" Then
             MsgBox("Valitse tai syötä Y-tunnus")
             Exit Sub
@@ -356,7 +356,7 @@ Partial Public Class frmPaaikkuna
         End If
     End Sub
 
-    Private Async Sub cmdApixLuoSiirtotunnukset_Click(sender As Object, e As EventArgs)
+    Private Async Sub cmdApixLuoSiirtotunnukset_Click(sender As Object, e As EventArgs) Handles cmdNoudaTransferID.Click
         ' ****************************************************************************************
         ' 2. Hae tunnistautumisen siirtotunnukset serveriltä ja kirjoita ne tiedostoon
         ' ****************************************************************************************
@@ -614,7 +614,7 @@ Partial Public Class frmPaaikkuna
 
     End Sub
 
-    Private Async Sub cmdApixLahetaTiedosto_Click(sender As Object, e As EventArgs)
+    Private Async Sub cmdApixLahetaTiedosto_Click(sender As Object, e As EventArgs) Handles cmdLahetaInvoiceZIP.Click
         ' ********************************************************************************************
         ' 3. Tiedoston lähetys (Verkkopostimerkki laitetaan tässä vaiheessa)
         ' ********************************************************************************************
@@ -824,7 +824,7 @@ Partial Public Class frmPaaikkuna
         End If
     End Sub
 
-    Private Async Sub cmdApixNoutoRajattu_Click(sender As Object, e As EventArgs)
+    Private Async Sub cmdApixNoutoRajattu_Click(sender As Object, e As EventArgs) Handles cmdVastaanotaLista.Click
 
         Dim dSHA256 As System.Security.Cryptography.SHA256 = System.Security.Cryptography.SHA256.Create()
 

@@ -59,7 +59,7 @@ Partial Class frmPaaikkuna
     End Sub
 
 
-    Private Async Sub Button3_Click(sender As Object, e As EventArgs) Handles cmdKatsoPostimerkkisaldo.Click
+    Private Async Sub Button3_Click(sender As Object, e As EventArgs)
         MsgBox("TÄMÄ TOIMINTO EI OLE VIELÄKÄÄN TOIMINNASSA, " & vbCrLf &
                "(UUSI Apix-toiminto toteutettanee FinVoiceApix-sovelluksessa ")
         Exit Sub
@@ -84,7 +84,7 @@ Partial Class frmPaaikkuna
             System.Diagnostics.Process.Start("https://registration.apix.fi")
         End If
     End Sub
-    Private Async Sub Button6_Click(sender As Object, e As EventArgs) Handles cmdNoudaTransferID.Click
+    Private Async Sub Button6_Click(sender As Object, e As EventArgs)
     End Sub
 
     Private Async Sub cmdTunnistauduKayttajana_Click(sender As Object, e As EventArgs)
@@ -100,7 +100,7 @@ Partial Class frmPaaikkuna
             hf = AinHakesto() & ytunnus & ".idt"
         End If
         paamaaritykset = File.ReadAllLines(hf)
-        paamaaritysString = paamaaritykset(0)
+        paamaaritysString = paamaaritykset(1)
         Return paamaaritysString
     End Function
     Function LueTransferId(ytunnus As String) As String
@@ -113,7 +113,7 @@ Partial Class frmPaaikkuna
             hf = AinHakesto() & ytunnus & ".idt"
         End If
         paamaaritykset = File.ReadAllLines(hf)
-        paamaaritysString = paamaaritykset(1)
+        paamaaritysString = paamaaritykset(0)
         Return paamaaritysString
     End Function
     Function LueUniqueCompanyId(ytunnus As String) As String
@@ -130,7 +130,7 @@ Partial Class frmPaaikkuna
         Return paamaaritysString
     End Function
 
-    Private Async Sub cmdLahetaInvoiceZIP_Click(sender As Object, e As EventArgs) Handles cmdLahetaInvoiceZIP.Click
+    Private Async Sub cmdLahetaInvoiceZIP_Click(sender As Object, e As EventArgs)
     End Sub
 
     Private Sub cmdSelaaLahetettava_Click(sender As Object, e As EventArgs) Handles cmdSelaaLahetettava.Click
@@ -151,7 +151,7 @@ Partial Class frmPaaikkuna
         End If
     End Sub
 
-    Private Async Sub cmdVastaanotaLista_Click(sender As Object, e As EventArgs) Handles cmdVastaanotaLista.Click
+    Private Async Sub cmdVastaanotaLista_Click(sender As Object, e As EventArgs)
     End Sub
 
     Sub TaytaLstYritykset(Optional optista As String = "")

@@ -26,7 +26,9 @@ Module Program
             Dim k = rivi.Split(";"c)
             If k.Length < 5 Then Continue For
             yritykset.Add(New Yritys With {.Ytunnus = k(0).Trim, .Nimi = k(1).Trim, .Kayttaja = k(2).Trim, .Salasana = k(3),
-                          .Laskutus = k(4).Trim = "laskutus", .Saldo = If(k(4).Trim = "laskutus", 0, CInt(k(4)))})
+                          .Laskutus = k(4).Trim = "laskutus", .Saldo = If(k(4).Trim = "laskutus", 0, CInt(k(4))),
+                          .TransferID = Johdettu(k, "TransferID"), .KeyFromService = Johdettu(k, "TransferKeyFromService"),
+                          .KeyFromApp = Johdettu(k, "TransferKeyFromApp")})
         Next
         Dim kuuntelija As New HttpListener
         kuuntelija.Prefixes.Add("http://127.0.0.1:" & args(0) & "/")
@@ -55,11 +57,6 @@ Module Program
                 If y Is Nothing Then Return Vastaus("ERR", "4040", "Invalid Customer")
                 If y.Kayttaja <> q("uid") OrElse q("d") <> Tiiviste(q("id"), q("idq"), q("uid"), q("ts"), Heksana(y.Salasana)) Then
                     Return Vastaus("ERR", "4010", "Käyttäjätunnus, salasana tai tiiviste ei kelpaa")
-                End If
-                If y.TransferID Is Nothing Then
-                    y.TransferID = Uusi()
-                    y.KeyFromService = Uusi()
-                    y.KeyFromApp = Uusi()
                 End If
                 Return Vastaus("OK", "2000", "", Ryhma("TransferID", y.TransferID, "TransferKeyFromService", y.KeyFromService, "TransferKeyFromApp", y.KeyFromApp))
 
@@ -119,7 +116,7 @@ Module Program
                 End Using
 
             Case "/saldo"
-                Dim y = yritykset.FirstOrDefault(Function(x) x.KeyFromApp IsNot Nothing AndAlso x.KeyFromApp = q("id"))
+                Dim y = yritykset.FirstOrDefault(Function(x) x.KeyFromApp = q("id"))
                 If y Is Nothing Then Return Vastaus("ERR", "4040", "Invalid Customer")
                 Return Vastaus("OK", "2000", "", Ryhma("Saldo", If(y.Laskutus, "90000", CStr(y.Saldo))))
         End Select
@@ -129,7 +126,7 @@ Module Program
 
     ' The company whose transfer ID this is, if the digest over the parts and its key fits.
     Private Function Tunnistettu(traID As String, d As String, ParamArray osat() As String) As Yritys
-        Dim y = yritykset.FirstOrDefault(Function(x) x.TransferID IsNot Nothing AndAlso x.TransferID = traID)
+        Dim y = yritykset.FirstOrDefault(Function(x) x.TransferID = traID)
         If y Is Nothing OrElse d <> Tiiviste(osat.Concat({y.KeyFromService}).ToArray()) Then Return Nothing
         Return y
     End Function
@@ -142,6 +139,12 @@ Module Program
         Using sha = Security.Cryptography.SHA256.Create()
             Return String.Concat(sha.ComputeHash(Text.Encoding.UTF8.GetBytes(teksti)).Select(Function(b) b.ToString("x2")))
         End Using
+    End Function
+
+    ' A company's transfer ID or key, made from its account, so that its .idt still serves after
+    ' the stand-in restarts.
+    Private Function Johdettu(tili() As String, nimi As String) As String
+        Return Heksana(tili(0) & "+" & tili(3) & "+" & nimi).Substring(0, 32)
     End Function
 
     Private Function Uusi() As String

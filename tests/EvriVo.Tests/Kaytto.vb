@@ -4,7 +4,7 @@ Public MustInherit Class Kaytto
     Implements IDisposable
 
     ' The program's data folder, and the file where the stand-in xdg-open notes what it opened.
-    Protected Shared ReadOnly Hakemisto As String = AinHakesto()
+    Protected Shared ReadOnly Hakemisto As String = AinHakesto().Replace("\", "/")
     Protected Shared ReadOnly Avatut As String = Path.Combine(Path.GetTempPath(), "evrivo-avatut.txt")
     Private ReadOnly tehdyt As New List(Of String)
 
@@ -22,7 +22,7 @@ Public MustInherit Class Kaytto
 
     ' Writes a file in the data folder (or elsewhere), removed again after the test.
     Protected Function Tee(nimi As String, sisalto As String) As String
-        Dim polku = If(Path.IsPathRooted(nimi), nimi, Hakemisto.Replace("\", "/") & nimi)
+        Dim polku = If(Path.IsPathRooted(nimi), nimi, Hakemisto & nimi)
         File.WriteAllText(polku, sisalto)
         tehdyt.Add(polku)
         Return polku
@@ -32,17 +32,35 @@ Public MustInherit Class Kaytto
         tehdyt.AddRange(polut)
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overridable Sub Dispose() Implements IDisposable.Dispose
         For Each p In tehdyt
             If File.Exists(p) Then File.Delete(p)
             If Directory.Exists(p) Then Directory.Delete(p, True)
         Next
     End Sub
 
-    ' Opens the main window as the program does and runs the steps on its thread.
+    ' The windows' thread. Under Mono the WinForms synchronization context hands every Await's
+    ' continuation to the first thread that made a window, so all tests run on this one.
+    Private Shared ReadOnly tehtavat As New Concurrent.BlockingCollection(Of Action)
+    Private Shared ReadOnly ikkunasaie As Threading.Thread = AloitaSaie()
+
+    Private Shared Function AloitaSaie() As Threading.Thread
+        Dim saie As New Threading.Thread(
+            Sub()
+                For Each tehtava In tehtavat.GetConsumingEnumerable()
+                    tehtava()
+                Next
+            End Sub) With {.IsBackground = True}
+        saie.SetApartmentState(Threading.ApartmentState.STA)
+        saie.Start()
+        Return saie
+    End Function
+
+    ' Opens the main window as the program does and runs the steps on the windows' thread.
     Protected Shared Sub Ikkunassa(vaiheet As Action(Of frmPaaikkuna))
         Dim virhe As Exception = Nothing
-        Dim saie As New Threading.Thread(
+        Dim valmis As New Threading.ManualResetEventSlim()
+        tehtavat.Add(
             Sub()
                 Dim ikkuna As New frmPaaikkuna
                 Try
@@ -52,12 +70,13 @@ Public MustInherit Class Kaytto
                 Catch ex As Exception
                     virhe = ex
                 Finally
+                    ajastimet.ForEach(Sub(a) a.Dispose())
+                    ajastimet.Clear()
                     ikkuna.Close()
+                    valmis.Set()
                 End Try
             End Sub)
-        saie.SetApartmentState(Threading.ApartmentState.STA)
-        saie.Start()
-        saie.Join()
+        valmis.Wait()
         If virhe IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(virhe).Throw()
     End Sub
 
@@ -72,37 +91,40 @@ Public MustInherit Class Kaytto
         Return True
     End Function
 
-    ' Answers the next window that fits, once it is shown.
-    Protected Shared Sub KunAukeaa(ehto As Func(Of Form, Boolean), vastaus As Action(Of Form))
+    ' Watches the shown windows until the test ends or the handler says it is done.
+    Private Shared ReadOnly ajastimet As New List(Of Timer)
+
+    Private Shared Sub Vahdi(kasittele As Func(Of Form, Boolean))
         Dim ajastin As New Timer With {.Interval = 100}
         AddHandler ajastin.Tick,
             Sub()
-                For Each f As Form In Application.OpenForms
-                    If f.Visible AndAlso ehto(f) Then
-                        ajastin.Stop()
-                        vastaus(f)
-                        Exit For
-                    End If
+                For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Visible).ToList()
+                    If kasittele(f) Then ajastin.Stop()
                 Next
             End Sub
+        ajastimet.Add(ajastin)
         ajastin.Start()
+    End Sub
+
+    ' Answers the next window that fits, once it is shown.
+    Protected Shared Sub KunAukeaa(ehto As Func(Of Form, Boolean), vastaus As Action(Of Form))
+        Vahdi(Function(f)
+                  If Not ehto(f) Then Return False
+                  vastaus(f)
+                  Return True
+              End Function)
     End Sub
 
     ' Reads every message box that opens into the list and answers it with the button given.
     Protected Shared Function Viestit(Optional nappi As String = "OK") As List(Of String)
         Dim luetut As New List(Of String)
-        Dim ajastin As New Timer With {.Interval = 100}
-        AddHandler ajastin.Tick,
-            Sub()
-                For Each f As Form In Application.OpenForms
-                    If f.Visible AndAlso f.GetType().Name = "MessageBoxForm" Then
-                        luetut.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
-                        Paina(f, nappi)
-                        Exit For
-                    End If
-                Next
-            End Sub
-        ajastin.Start()
+        Vahdi(Function(f)
+                  If f.GetType().Name = "MessageBoxForm" Then
+                      luetut.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
+                      Paina(f, nappi)
+                  End If
+                  Return False
+              End Function)
         Return luetut
     End Function
 
@@ -116,6 +138,21 @@ Public MustInherit Class Kaytto
             Paina(c, teksti)
         Next
     End Sub
+
+    ' Starts a process. Within the tests System.Diagnostics.Process also names the program's opener
+    ' of stubs/Process.vb, so the real one is reached through its assembly.
+    Protected Shared Function Kaynnista(ohje As ProcessStartInfo) As Object
+        Return GetType(ProcessStartInfo).Assembly.GetType("System.Diagnostics.Process").
+            GetMethod("Start", {GetType(ProcessStartInfo)}).Invoke(Nothing, {ohje})
+    End Function
+
+    ' Runs the step and returns the text of the file that the program then opens.
+    Protected Shared Function AvattuTeksti(vaihe As Action) As String
+        Dim ennen = Avattu().Length
+        vaihe()
+        Assert.True(Odota(Function() Avattu().Length > ennen))
+        Return File.ReadAllText(Avattu().Last())
+    End Function
 
     ' What the stand-in xdg-open was handed, one line an opening.
     Protected Shared Function Avattu() As String()

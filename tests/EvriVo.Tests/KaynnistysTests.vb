@@ -1,0 +1,55 @@
+' Job 11: EvriVo started by another program to send a batch, and the rules of that start.
+Public Class KaynnistysTests
+    Inherits ApixKaytto
+
+    Private ReadOnly lahetetyt As String = Hakemisto & "testi/lahetetyt/9900011-1/"
+
+    Public Sub New()
+        Poista(lahetetyt, Hakemisto & "testi/lahetetyt_zipit/9900011-1", Hakemisto & "isannointi/9900011-1", Hakemisto & "laskutus/9900011-1")
+        Ikkunassa(
+            Sub(ikkuna)
+                ikkuna.optTesti.PerformClick()
+                Lisaa(ikkuna, "9900011-1", "Myyjä Oy", "myyja@esimerkki.example", "salasana1")
+            End Sub)
+    End Sub
+
+    ' Sends a Finvoice file of invoices 9201 and 9202, the first with attachments and a PDF
+    ' under the folder given; returns the sent laskut.xml and the reply.
+    Private Function Laheta(liitekansio As String, valinta As String) As String()
+        Directory.CreateDirectory(Hakemisto & liitekansio & "/9900011-1/liitteet/9201")
+        File.WriteAllText(Hakemisto & liitekansio & "/9900011-1/liitteet/9201/liite.txt", "liite")
+        Directory.CreateDirectory(Hakemisto & liitekansio & "/9900011-1/9201")
+        File.WriteAllText(Hakemisto & liitekansio & "/9900011-1/9201/9201.pdf", "pdf")
+        Dim laskut = Tee(Path.GetTempFileName(), Finvoice("9900011-1", "9900012-2", "9201", "9202"))
+        Dim vastaus = Path.GetTempFileName()
+        Poista(vastaus)
+        Assert.True(Kaynnistetty(laskut & ";lähetys;" & vastaus & ";" & valinta & ";testi"))
+        Return {File.ReadAllText(Directory.GetFiles(Directory.GetDirectories(lahetetyt).Single(), "laskut.xml").Single()),
+                File.ReadAllText(vastaus), laskut}
+    End Function
+
+    <Fact>
+    Sub Job11_SendsTheBatchWithItsAttachmentsAndEnds()
+        Dim tulos = Laheta("isannointi", "WV")
+        Assert.Equal(1, Text.RegularExpressions.Regex.Matches(tulos(0), "<InvoiceUrlText>file://liite9201.zip</InvoiceUrlText>").Count)
+        Assert.Equal(1, Text.RegularExpressions.Regex.Matches(tulos(0), "APIX_ATTACHMENT").Count)
+        Assert.Equal("Lähetetty Finvoice-tiedosto " & tulos(2) & " mahdollisine liitteineen.", tulos(1))
+        Dim paketti = Directory.GetFiles(Hakemisto & "testi/lahetetyt_zipit/9900011-1", "laskut.zip", SearchOption.AllDirectories).Single()
+        Using zip = Compression.ZipFile.OpenRead(paketti)
+            Assert.Equal({"9201.pdf", "laskut.xml", "liite9201.zip"}, zip.Entries.Select(Function(e) e.Name).OrderBy(Function(n) n))
+        End Using
+        Dim raportti = File.ReadAllText(lahetetyt & "~sendinvoicezip.txt")
+        Assert.Contains("Lähetys onnistui", raportti)
+        Assert.Contains("Lasku 9202 toimitettu ostajan 9900012-2 verkkolaskuosoitteeseen", raportti)
+    End Sub
+
+    <Fact>
+    Sub Job11_UnregisteredSellerGetsItsMessageInTheReply()
+        Poista(Hakemisto & "testi/lahetetyt/9900018-8", Hakemisto & "testi/lahetetyt_zipit/9900018-8")
+        Dim laskut = Tee(Path.GetTempFileName(), Finvoice("9900018-8", "9900012-2", "9301"))
+        Dim vastaus = Path.GetTempFileName()
+        Poista(vastaus)
+        Assert.True(Kaynnistetty(laskut & ";lähetys;" & vastaus & ";WV;testi"))
+        Assert.Equal("Y-tunnusta 9900018-8 ei ole rekisteröity Asteriin ja/tai Apixiin testipuolelle!", File.ReadAllText(vastaus))
+    End Sub
+End Class
