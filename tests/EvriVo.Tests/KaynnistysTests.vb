@@ -52,4 +52,10 @@ Public Class KaynnistysTests
         Assert.True(Kaynnistetty(laskut & ";lähetys;" & vastaus & ";WV;testi"))
         Assert.Equal("Y-tunnusta 9900018-8 ei ole rekisteröity Asteriin ja/tai Apixiin testipuolelle!", File.ReadAllText(vastaus))
     End Sub
+
+    <Fact>
+    Sub OtherThanWV_TakesTheAttachmentsFromLaskutus()
+        Dim tulos = Laheta("laskutus", "muu")
+        Assert.Contains("<InvoiceUrlText>file://liite9201.zip</InvoiceUrlText>", tulos(0))
+    End Sub
 End Class
