@@ -16,6 +16,7 @@ Public Class KaynnistysTests
     ' Sends a Finvoice file of invoices 9201 and 9202, the first with attachments and a PDF
     ' under the folder given; returns the sent laskut.xml and the reply.
     Private Function Laheta(liitekansio As String, valinta As String) As String()
+        If Not Directory.Exists(Hakemisto & liitekansio) Then Poista(Hakemisto & liitekansio)
         Directory.CreateDirectory(Hakemisto & liitekansio & "/9900011-1/liitteet/9201")
         File.WriteAllText(Hakemisto & liitekansio & "/9900011-1/liitteet/9201/liite.txt", "liite")
         Directory.CreateDirectory(Hakemisto & liitekansio & "/9900011-1/9201")
