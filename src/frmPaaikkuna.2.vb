@@ -170,10 +170,10 @@ Partial Public Class frmPaaikkuna
         Dim idq As String = "y-tunnus"
         Dim appID As String = "kayttaja@esimerkki.example"
 
-        Dim teksti As String = tunnus + "+" + idq + "+" + appID + "+" + _timeStampStringi + "+" + salasananTiiviste
+        Dim teksti As String = "Taldania+" + ohjelmaversio + "+" + siirtotunnus + "+" + _timeStampStringi + "+" + muuntaja
         bytes = globalit.Byteiksi(teksti)
         hash = dSHA256.ComputeHash(bytes)
-        Dim hashoitu_teksti As String = globalit.Tekstiksi(hash)
+        Dim hashoitu_teksti As String = globalit.Bytes_To_Hex(hash)
 
         Dim urlSendInvoice As String
         If gTesti Then
@@ -441,14 +441,14 @@ Partial Public Class frmPaaikkuna
             urlTransferID = My.Settings.ApixTestiApi & "/app-transferID" _
                         & "?id=" & tunnus _
                         & "&idq=" & idq _
-                        & "&uid=" & appID _
+                        & "&uid=" & Uri.EscapeDataString(appID) _
                         & "&ts=" & _timeStampStringi _
                         & "&d=SHA-256:" & digestString
         Else
             urlTransferID = My.Settings.ApixApi & "/app-transferID" _
                         & "?id=" & tunnus _
                         & "&idq=" & idq _
-                        & "&uid=" & appID _
+                        & "&uid=" & Uri.EscapeDataString(appID) _
                         & "&ts=" & _timeStampStringi _
                         & "&d=SHA-256:" & digestString
         End If
@@ -468,6 +468,9 @@ Partial Public Class frmPaaikkuna
             teksti = teksti & "Response" & vbCrLf & responseBodyAsText & vbCrLf & vbCrLf
             File.WriteAllText(globalit.AinHakesto & "~response_xferid2.txt", responseBodyAsText)
             Process.Start(globalit.AinHakesto & "~response_xferid2.txt")
+        Else
+            MsgBox("Virhe " & CInt(response.StatusCode) & vbCrLf & responseBodyAsText)
+            Exit Sub
         End If
 
         Dim _kommentti As String = ""
@@ -539,7 +542,9 @@ Partial Public Class frmPaaikkuna
             MsgBox("Virhe " & _statuscode & vbCrLf & _freetext & _lkommentti)
         End If
 
-        File.WriteAllText(idtTiedosto, _kommentti)
+        If Not IsNothing(_appTransferID) And Not IsNothing(_appTransferKeyFromService) And Not IsNothing(_appTransferKeyFromApp) Then
+            File.WriteAllText(idtTiedosto, _kommentti)
+        End If
         TaytaLstYritykset("")
 
     End Sub
@@ -593,9 +598,9 @@ Partial Public Class frmPaaikkuna
 
         Dim urlTunnistaudu As String
         If gTesti Then
-            urlTunnistaudu = "https://test-api.apix.fi/authuser" & "?uid=" & appl & "&t=" & _timeStampStringi & "&d=SHA-256:" & hashoitu_teksti & "&pass=" & salasana
+            urlTunnistaudu = "https://test-api.apix.fi/authuser" & "?uid=" & Uri.EscapeDataString(appl) & "&t=" & _timeStampStringi & "&d=SHA-256:" & hashoitu_teksti & "&pass=" & Uri.EscapeDataString(salasana)
         Else
-            urlTunnistaudu = "https://api.apix.fi/authuser" & "?uid=" & appl & "&t=" & _timeStampStringi & "&d=SHA-256:" & hashoitu_teksti & "&pass=" & salasana
+            urlTunnistaudu = "https://api.apix.fi/authuser" & "?uid=" & Uri.EscapeDataString(appl) & "&t=" & _timeStampStringi & "&d=SHA-256:" & hashoitu_teksti & "&pass=" & Uri.EscapeDataString(salasana)
         End If
 
         Dim client As System.Net.Http.HttpClient = New System.Net.Http.HttpClient()
@@ -618,6 +623,11 @@ Partial Public Class frmPaaikkuna
         ' ********************************************************************************************
         ' 3. Tiedoston lähetys (Verkkopostimerkki laitetaan tässä vaiheessa)
         ' ********************************************************************************************
+
+        If lstYtunnus.Text.Trim = "" Then
+            MsgBox("Valitse tai syötä Y-tunnus")
+            Exit Sub
+        End If
 
         Cursor = Cursors.WaitCursor
 
@@ -724,6 +734,7 @@ Partial Public Class frmPaaikkuna
 
                 Dim lahetysStatus = vastaus.<Response>.<Status>.Value
                 If lahetysStatus = "ERR" Then
+                    errstatus = True
                     teksti = teksti + "Lähetys epäonnistui" + vbCrLf + vbCrLf
                     Dim yy = From FreeText In vastaus.Descendants("Response").Descendants("FreeText")
                              Select FreeText
@@ -813,7 +824,11 @@ Partial Public Class frmPaaikkuna
             Catch ex As Exception
             End Try
 
-            File.WriteAllText(versio.gParams(2), "Lähetetty Finvoice-tiedosto " & versio.gParams(0) + " mahdollisine liitteineen.")
+            If errstatus Then
+                File.WriteAllText(versio.gParams(2), "Finvoice-tiedoston " & versio.gParams(0) & " lähetys epäonnistui.")
+            Else
+                File.WriteAllText(versio.gParams(2), "Lähetetty Finvoice-tiedosto " & versio.gParams(0) + " mahdollisine liitteineen.")
+            End If
 
             Cursor = Cursors.Default
             End
@@ -825,6 +840,10 @@ Partial Public Class frmPaaikkuna
     End Sub
 
     Private Async Sub cmdApixNoutoRajattu_Click(sender As Object, e As EventArgs) Handles cmdVastaanotaLista.Click
+        If lstYtunnus.Text.Trim = "" Then
+            MsgBox("Valitse tai syötä Y-tunnus")
+            Exit Sub
+        End If
 
         Dim dSHA256 As System.Security.Cryptography.SHA256 = System.Security.Cryptography.SHA256.Create()
 
@@ -955,103 +974,104 @@ Partial Public Class frmPaaikkuna
                         Case "DueDate"
                             _dueDate = a.Value
                     End Select
-
-                    If _id <> "" And _status <> "" And _muuntaja <> "" Then
-                        Dim _otetanTaskuun As Boolean = True
-                        ' Onko laskun eräpäivä rajatulla aikavälillä?
-                        If minimiAika <> "" And maksimiAika <> "" Then
-                            If _dueDate < minimiAika Or _dueDate > maksimiAika Then
-                                _otetanTaskuun = False
-                            End If
-                        End If
-
-                        If frmNoutorajaus.optKaikki.Checked And _status <> "UNRECEIVED" And _status <> "RECEIVED" Then
-                            _otetanTaskuun = False
-                        End If
-
-                        ' Laskun status on vastaanottamaton?
-                        If frmNoutorajaus.optNoutamattomat.Checked And _status <> "UNRECEIVED" Then
-                            _otetanTaskuun = False
-                        End If
-
-                        If _otetanTaskuun Then
-
-                            nowtimeOfInquiry = Now
-                            _vuosi = Format(Year(nowtimeOfInquiry), "0000")
-                            _kuukausi = Format(Month(nowtimeOfInquiry), "00")
-                            _paivays = Format(Day(nowtimeOfInquiry), "00")
-                            _tunti = Format(Hour(nowtimeOfInquiry), "00")
-                            _minuutti = Format(Minute(nowtimeOfInquiry), "00")
-                            _sekunti = Format(Second(nowtimeOfInquiry), "00")
-                            _timeStampStringi = _vuosi & _kuukausi & _paivays & _tunti & _minuutti & _sekunti
-
-                            st = _id + "+" + _timeStampStringi + "+" + _muuntaja
-
-                            bytes = globalit.Byteiksi(st)
-                            hash = dSHA256.ComputeHash(bytes)
-
-                            digestString = globalit.Bytes_To_Hex(hash)
-
-                            If gTesti Then
-                                urlNoudettuRajattu = My.Settings.ApixTestiTerminal & "/download" _
-                                    & "?SID=" & _id _
-                                    & "&t=" & _timeStampStringi _
-                                    & "&d=SHA-256:" & digestString
-                            Else
-                                urlNoudettuRajattu = My.Settings.ApixTerminal & "/download" _
-                                    & "?SID=" & _id _
-                                    & "&t=" & _timeStampStringi _
-                                    & "&d=SHA-256:" & digestString
-                            End If
-
-                            Dim client2 As System.Net.Http.HttpClient = New System.Net.Http.HttpClient()
-                            Dim request2 As System.Net.Http.HttpRequestMessage = New System.Net.Http.HttpRequestMessage()
-                            request2.RequestUri = New Uri(urlNoudettuRajattu)
-                            request2.Method = System.Net.Http.HttpMethod.Get
-
-                            Dim response2 = Await client2.SendAsync(request2)
-                            Dim responseBodyAsText2() As Byte = Await response2.Content.ReadAsByteArrayAsync()
-
-                            Dim _zipinnimi As String
-                            _zipinnimi = "" & _documentId & "_" & _senderName & "_" & _dueDate & "_" & _amountToPay.Replace(".", ",") & ".zip"
-                            _zipinnimi = TiedostonimenOsa(_zipinnimi)
-                            File.WriteAllBytes(globalit.AinHakesto() & globalit.gYmparisto & "\noudetut\" & _lahettajaKansio & "\" & _zipinnimi, responseBodyAsText2)
-
-                            ' Pura lasku ja lue invoice.xml:n sisältö merkkijonoon
-                            Dim _tiedostonimi As String = globalit.AinHakesto() & globalit.gYmparisto & "\noudetut\" & _lahettajaKansio & "\" & _zipinnimi
-                            Dim _kansio As String = _tiedostonimi.Substring(0, _tiedostonimi.Length - 4)
-
-                            ' Jo aiemmin purettu kansio poistetaan ennen uutta purkua
-                            If System.IO.Directory.Exists(_kansio) Then
-                                Dim tiedostonimet As String() = System.IO.Directory.GetFiles(_kansio)
-                                For Each tiedostonimi As String In tiedostonimet
-                                    lblStatus.Text = "D7/Poistetaan tiedosto " & tiedostonimi
-                                    System.IO.File.Delete(tiedostonimi)
-                                    lblStatus.Text = "D7/Poistettu tiedosto " & tiedostonimi
-                                Next
-                                lblStatus.Text = "D8/Poistetaan kansio " & _kansio
-                                System.IO.Directory.Delete(_kansio)
-                                lblStatus.Text = "D8/Poistettu kansio " & _kansio
-                            End If
-
-                            System.IO.Compression.ZipFile.ExtractToDirectory(_tiedostonimi, _kansio)
-                            lblStatus.Text = "D9/Luetaan kokosisalto " & _kansio & "\invoice.xml"
-
-                            kansioRajattu = kansioRajattu & File.ReadAllText(_kansio & "\invoice.xml", System.Text.Encoding.GetEncoding(1252)).Replace("><", ">" & vbCrLf & "<")
-                            lblStatus.Text = "D9/Luettu kokosisalto " & _kansio & "\invoice.xml"
-
-                        End If
-
-                        ' Nollataan arvot, jotta niitä ei jää seuraavalle laskulle
-                        _id = ""
-                        _status = ""
-                        _muuntaja = ""
-                        _documentId = ""
-                        _senderName = ""
-                        _amountToPay = ""
-                        _dueDate = ""
-                    End If
                 Next
+
+                If _id <> "" And _status <> "" And _muuntaja <> "" Then
+                    Dim _otetanTaskuun As Boolean = True
+                    ' Onko laskun eräpäivä rajatulla aikavälillä?
+                    If minimiAika <> "" And maksimiAika <> "" Then
+                        If _dueDate < minimiAika Or _dueDate > maksimiAika Then
+                            _otetanTaskuun = False
+                        End If
+                    End If
+
+                    If frmNoutorajaus.optKaikki.Checked And _status <> "UNRECEIVED" And _status <> "RECEIVED" Then
+                        _otetanTaskuun = False
+                    End If
+
+                    ' Laskun status on vastaanottamaton?
+                    If frmNoutorajaus.optNoutamattomat.Checked And _status <> "UNRECEIVED" Then
+                        _otetanTaskuun = False
+                    End If
+
+                    If _otetanTaskuun Then
+
+                        nowtimeOfInquiry = Now
+                        _vuosi = Format(Year(nowtimeOfInquiry), "0000")
+                        _kuukausi = Format(Month(nowtimeOfInquiry), "00")
+                        _paivays = Format(Day(nowtimeOfInquiry), "00")
+                        _tunti = Format(Hour(nowtimeOfInquiry), "00")
+                        _minuutti = Format(Minute(nowtimeOfInquiry), "00")
+                        _sekunti = Format(Second(nowtimeOfInquiry), "00")
+                        _timeStampStringi = _vuosi & _kuukausi & _paivays & _tunti & _minuutti & _sekunti
+
+                        st = _id + "+" + _timeStampStringi + "+" + _muuntaja
+
+                        bytes = globalit.Byteiksi(st)
+                        hash = dSHA256.ComputeHash(bytes)
+
+                        digestString = globalit.Bytes_To_Hex(hash)
+
+                        If gTesti Then
+                            urlNoudettuRajattu = My.Settings.ApixTestiTerminal & "/download" _
+                                & "?SID=" & _id _
+                                & "&t=" & _timeStampStringi _
+                                & "&d=SHA-256:" & digestString
+                        Else
+                            urlNoudettuRajattu = My.Settings.ApixTerminal & "/download" _
+                                & "?SID=" & _id _
+                                & "&t=" & _timeStampStringi _
+                                & "&d=SHA-256:" & digestString
+                        End If
+
+                        Dim client2 As System.Net.Http.HttpClient = New System.Net.Http.HttpClient()
+                        Dim request2 As System.Net.Http.HttpRequestMessage = New System.Net.Http.HttpRequestMessage()
+                        request2.RequestUri = New Uri(urlNoudettuRajattu)
+                        request2.Method = System.Net.Http.HttpMethod.Get
+
+                        Dim response2 = Await client2.SendAsync(request2)
+                        Dim responseBodyAsText2() As Byte = Await response2.Content.ReadAsByteArrayAsync()
+                        client2.Dispose()
+
+                        Dim _zipinnimi As String
+                        _zipinnimi = "" & _documentId & "_" & _senderName & "_" & _dueDate & "_" & _amountToPay.Replace(".", ",") & ".zip"
+                        _zipinnimi = TiedostonimenOsa(_zipinnimi)
+                        File.WriteAllBytes(globalit.AinHakesto() & globalit.gYmparisto & "\noudetut\" & _lahettajaKansio & "\" & _zipinnimi, responseBodyAsText2)
+
+                        ' Pura lasku ja lue invoice.xml:n sisältö merkkijonoon
+                        Dim _tiedostonimi As String = globalit.AinHakesto() & globalit.gYmparisto & "\noudetut\" & _lahettajaKansio & "\" & _zipinnimi
+                        Dim _kansio As String = _tiedostonimi.Substring(0, _tiedostonimi.Length - 4)
+
+                        ' Jo aiemmin purettu kansio poistetaan ennen uutta purkua
+                        If System.IO.Directory.Exists(_kansio) Then
+                            Dim tiedostonimet As String() = System.IO.Directory.GetFiles(_kansio)
+                            For Each tiedostonimi As String In tiedostonimet
+                                lblStatus.Text = "D7/Poistetaan tiedosto " & tiedostonimi
+                                System.IO.File.Delete(tiedostonimi)
+                                lblStatus.Text = "D7/Poistettu tiedosto " & tiedostonimi
+                            Next
+                            lblStatus.Text = "D8/Poistetaan kansio " & _kansio
+                            System.IO.Directory.Delete(_kansio)
+                            lblStatus.Text = "D8/Poistettu kansio " & _kansio
+                        End If
+
+                        System.IO.Compression.ZipFile.ExtractToDirectory(_tiedostonimi, _kansio)
+                        lblStatus.Text = "D9/Luetaan kokosisalto " & _kansio & "\invoice.xml"
+
+                        kansioRajattu = kansioRajattu & File.ReadAllText(_kansio & "\invoice.xml", System.Text.Encoding.GetEncoding(1252)).Replace("><", ">" & vbCrLf & "<")
+                        lblStatus.Text = "D9/Luettu kokosisalto " & _kansio & "\invoice.xml"
+
+                    End If
+
+                    ' Nollataan arvot, jotta niitä ei jää seuraavalle laskulle
+                    _id = ""
+                    _status = ""
+                    _muuntaja = ""
+                    _documentId = ""
+                    _senderName = ""
+                    _amountToPay = ""
+                    _dueDate = ""
+                End If
 
             Next
 

@@ -187,53 +187,51 @@ Partial Class frmPaaikkuna
         ' When started by another program, the business ID given by the caller is picked without
         ' user action. The match is a prefix test on the "ID / name" entry text.
         If versio.gKaynnistettyMuustaTaldaniaOhjelmasta Then
-            If lstYtunnus.Items.Count > 0 Then
-                lstYtunnus.SelectedIndex = 0
-                Dim i As Integer
-                Dim loytyi As Boolean = False
+            If lstYtunnus.Items.Count > 0 Then lstYtunnus.SelectedIndex = 0
+            Dim i As Integer
+            Dim loytyi As Boolean = False
 
-                For i = 0 To lstYtunnus.Items.Count - 1
+            For i = 0 To lstYtunnus.Items.Count - 1
+                lstYtunnus.SelectedIndex = i
+                If lstYtunnus.Text.StartsWith(globalit.gYtunnus) Then
                     lstYtunnus.SelectedIndex = i
-                    If lstYtunnus.Text.StartsWith(globalit.gYtunnus) Then
-                        lstYtunnus.SelectedIndex = i
-                        loytyi = True
-                        Exit For
-                    End If
-                Next
-                ' No matching entry was found. The message goes to the file named by gParams(2)
-                ' and to ~eirek.tmp, which is opened with its default application. After that, End
-                ' stops the whole process at once, so nothing is sent.
-                If Not loytyi Then
+                    loytyi = True
+                    Exit For
+                End If
+            Next
+            ' No matching entry was found. The message goes to the file named by gParams(2)
+            ' and to ~eirek.tmp, which is opened with its default application. After that, End
+            ' stops the whole process at once, so nothing is sent.
+            If Not loytyi Then
 
-                    lblStatus.Text = "D2/Tutkitaan, onko tiedostoa: " & versio.gParams(2)
-                    If System.IO.File.Exists(versio.gParams(2)) Then
-                        lblStatus.Text = "D2/On. Poistetaan tiedosto: " & versio.gParams(2)
-                        Kill(versio.gParams(2))
-                        lblStatus.Text = "D2/Poistettu tiedosto: " & versio.gParams(2)
-                    End If
-
-                    System.IO.File.WriteAllText(versio.gParams(2), "Y-tunnusta " & globalit.gYtunnus & " ei ole rekisteröity Asteriin ja/tai Apixiin " & globalit.gYmparisto & "puolelle!")
-                    ' WriteAllText does not create folders, so the environment\lahetetyt\ID folder
-                    ' must already exist.
-                    Dim hak As String = globalit.AinHakesto() & globalit.gYmparisto & "\lahetetyt\" & globalit.gYtunnus & "\~eirek.tmp"
-                    lblStatus.Text = "D3/Tutkitaan, onko tiedostoa: " & hak
-                    If System.IO.File.Exists(hak) Then
-                        lblStatus.Text = "D3/On. poistetaan tiedosto: " & hak
-                        Kill(hak)
-                        lblStatus.Text = "D3/On. poistettu tiedosto: " & hak
-                    End If
-
-                    System.IO.File.WriteAllText(hak, "Y-tunnusta " & globalit.gYtunnus & " ei ole rekisteröity Asteriin ja/tai Apixiin " & globalit.gYmparisto & "puolelle!")
-                    Process.Start(hak)
-                    End 'Komentorivillä annettua yritystä ei löytynyt .idt-tiedoston avulla. -Keskeytetään toiminta.
-
+                lblStatus.Text = "D2/Tutkitaan, onko tiedostoa: " & versio.gParams(2)
+                If System.IO.File.Exists(versio.gParams(2)) Then
+                    lblStatus.Text = "D2/On. Poistetaan tiedosto: " & versio.gParams(2)
+                    Kill(versio.gParams(2))
+                    lblStatus.Text = "D2/Poistettu tiedosto: " & versio.gParams(2)
                 End If
 
-                ' With the matching ID selected, the zip given by the caller is sent at once, as
-                ' if the button were pressed.
-                txtLahetettavaZIP.Text = globalit.gKokoLaskunZippi
-                cmdLahetaInvoiceZIP.PerformClick()
+                System.IO.File.WriteAllText(versio.gParams(2), "Y-tunnusta " & globalit.gYtunnus & " ei ole rekisteröity Asteriin ja/tai Apixiin " & globalit.gYmparisto & "puolelle!")
+                ' WriteAllText does not create folders, so the environment\lahetetyt\ID folder
+                ' must already exist.
+                Dim hak As String = globalit.AinHakesto() & globalit.gYmparisto & "\lahetetyt\" & globalit.gYtunnus & "\~eirek.tmp"
+                lblStatus.Text = "D3/Tutkitaan, onko tiedostoa: " & hak
+                If System.IO.File.Exists(hak) Then
+                    lblStatus.Text = "D3/On. poistetaan tiedosto: " & hak
+                    Kill(hak)
+                    lblStatus.Text = "D3/On. poistettu tiedosto: " & hak
+                End If
+
+                System.IO.File.WriteAllText(hak, "Y-tunnusta " & globalit.gYtunnus & " ei ole rekisteröity Asteriin ja/tai Apixiin " & globalit.gYmparisto & "puolelle!")
+                Process.Start(hak)
+                End 'Komentorivillä annettua yritystä ei löytynyt .idt-tiedoston avulla. -Keskeytetään toiminta.
+
             End If
+
+            ' With the matching ID selected, the zip given by the caller is sent at once, as
+            ' if the button were pressed.
+            txtLahetettavaZIP.Text = globalit.gKokoLaskunZippi
+            cmdLahetaInvoiceZIP.PerformClick()
         End If
     End Sub
 

@@ -119,6 +119,8 @@ kaa:
         Dim zipHakemisto As String = "c:\example\result.zip"
         Dim uusiHakemisto As String = "c:\example\extract"
 
+        If File.Exists(zipHakemisto) Then File.Delete(zipHakemisto)
+        If Directory.Exists(uusiHakemisto) Then Directory.Delete(uusiHakemisto, True)
         System.IO.Compression.ZipFile.CreateFromDirectory(aloitusHakemisto, zipHakemisto)
         System.IO.Compression.ZipFile.ExtractToDirectory(zipHakemisto, uusiHakemisto)
     End Sub

@@ -127,11 +127,11 @@ Namespace My
 
                             ' Moves to this invoice's closing line so the next seller and number
                             ' are searched only in later invoices.
-                            Do While j <= UBound(rivit) And Not rivit(j).Contains("</Finvoice>")
+                            Do While j <= UBound(rivit) AndAlso Not rivit(j).Contains("</Finvoice>")
                                 j = j + 1
                             Loop
                             rivilisays = ""
-                            If IO.Directory.Exists(liitehakemisto) And rivit(j).Contains("</Finvoice>") Then
+                            If IO.Directory.Exists(liitehakemisto) AndAlso j <= UBound(rivit) AndAlso rivit(j).Contains("</Finvoice>") Then
                                 rivilisays = "<InvoiceUrlNameText>APIX_ATTACHMENT</InvoiceUrlNameText>" & vbNewLine
                                 rivilisays = rivilisays & "<InvoiceUrlText>file://liite" & laskunnro & ".zip</InvoiceUrlText>" & vbNewLine
                                 rivit(j) = rivit(j).Replace("</Finvoice>", rivilisays & "</Finvoice>")

@@ -94,9 +94,9 @@ Module Program
             Case "/list2"
                 Dim y = Tunnistettu(q("TraID"), q("d"), q("TraID"), q("t"))
                 If y Is Nothing Then Return Vastaus("ERR", "4010", "Siirtotunnus tai tiiviste ei kelpaa")
-                Return Vastaus("OK", "2000", "", y.Saapuneet.Select(Function(a) Ryhma("DocumentID", a.DocumentID, "SenderName", a.SenderName,
-                    "AmountToPay", a.AmountToPay, "DueDate", a.DueDate, "StorageID", a.StorageID,
-                    "StorageStatus", If(a.Noudettu, "RECEIVED", "UNRECEIVED"), "StorageKey", a.StorageKey)).ToArray())
+                Return Vastaus("OK", "2000", "", y.Saapuneet.Select(Function(a) Ryhma("StorageID", a.StorageID,
+                    "StorageStatus", If(a.Noudettu, "RECEIVED", "UNRECEIVED"), "StorageKey", a.StorageKey,
+                    "DocumentID", a.DocumentID, "SenderName", a.SenderName, "AmountToPay", a.AmountToPay, "DueDate", a.DueDate)).ToArray())
 
             Case "/download"
                 Dim a = yritykset.SelectMany(Function(x) x.Saapuneet).FirstOrDefault(Function(x) x.StorageID = q("SID"))

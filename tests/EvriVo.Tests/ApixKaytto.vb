@@ -13,7 +13,8 @@ Public MustInherit Class ApixKaytto
         vapaa.Stop()
         Dim tilit = Tee(Path.GetTempFileName(), String.Join(vbLf,
             "9900011-1;Myyjä Oy;myyja@esimerkki.example;salasana1;50",
-            "9900012-2;Ostaja Oy;ostaja@esimerkki.example;salasana2;laskutus"))
+            "9900012-2;Ostaja Oy;ostaja@esimerkki.example;salasana2;laskutus",
+            "9900013-3;Kolmas Oy;kolmas+apix@esimerkki.example;salasana3;50"))
         apix = Kaynnista(New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ApixStub.exe") & """ " & Osoite.Split(":"c)(2) & " """ & tilit & """") With {
             .UseShellExecute = False, .RedirectStandardOutput = True})
         apix.StandardOutput.ReadLine()
@@ -28,8 +29,9 @@ Public MustInherit Class ApixKaytto
         MyBase.Dispose()
     End Sub
 
-    ' Job 5 as a user runs it: the dialog filled in and OK; waits for the company in the list.
-    Protected Sub Lisaa(ikkuna As frmPaaikkuna, ytunnus As String, nimi As String, kayttaja As String, salasana As String)
+    ' Job 5 as a user runs it: the dialog filled in and OK; waits for the company in the list
+    ' unless told not to.
+    Protected Sub Lisaa(ikkuna As frmPaaikkuna, ytunnus As String, nimi As String, kayttaja As String, salasana As String, Optional listaan As Boolean = True)
         Dim etuliite = If(ikkuna.optTesti.Checked, "testi-", "")
         Poista(Hakemisto & etuliite & ytunnus & ".idt", Hakemisto & etuliite & ytunnus & ".nim")
         KunAukeaa(Function(f) TypeOf f Is frmKayttajatunnusJaSalasana,
@@ -42,7 +44,7 @@ Public MustInherit Class ApixKaytto
                       Paina(d, "OK")
                   End Sub)
         ikkuna.cmdNoudaTransferID.PerformClick()
-        Assert.True(Odota(Function() ikkuna.lstYtunnus.Items.Contains(ytunnus & " / " & nimi)))
+        If listaan Then Assert.True(Odota(Function() ikkuna.lstYtunnus.Items.Contains(ytunnus & " / " & nimi)))
     End Sub
 
     Protected Shared Sub Valitse(ikkuna As frmPaaikkuna, ytunnus As String)

@@ -44,14 +44,22 @@ Public Class KaynnistysTests
         Assert.Contains("Lasku 9202 toimitettu ostajan 9900012-2 verkkolaskuosoitteeseen", raportti)
     End Sub
 
-    <Fact>
-    Sub Job11_UnregisteredSellerGetsItsMessageInTheReply()
-        Poista(Hakemisto & "testi/lahetetyt/9900018-8", Hakemisto & "testi/lahetetyt_zipit/9900018-8")
-        Dim laskut = Tee(Path.GetTempFileName(), Finvoice("9900018-8", "9900012-2", "9301"))
+    ' Starts a send of one invoice of the seller given in test; returns the Finvoice file and the reply.
+    Private Function Yksi(myyja As String) As String()
+        Poista(Hakemisto & "testi/lahetetyt/" & myyja, Hakemisto & "testi/lahetetyt_zipit/" & myyja)
+        Dim laskut = Tee(Path.GetTempFileName(), Finvoice(myyja, "9900012-2", "9301"))
         Dim vastaus = Path.GetTempFileName()
         Poista(vastaus)
         Assert.True(Kaynnistetty(laskut & ";lähetys;" & vastaus & ";WV;testi"))
-        Assert.Equal("Y-tunnusta 9900018-8 ei ole rekisteröity Asteriin ja/tai Apixiin testipuolelle!", File.ReadAllText(vastaus))
+        Return {laskut, File.ReadAllText(vastaus)}
+    End Function
+
+    <Fact>
+    Sub Job11_UnregisteredSellerOrFailedSendIsToldInTheReply()
+        Assert.Equal("Y-tunnusta 9900018-8 ei ole rekisteröity Asteriin ja/tai Apixiin testipuolelle!", Yksi("9900018-8")(1))
+        Tee("testi-9900017-7.idt", "tuntematon" & vbLf & "avain" & vbLf & "tunnus")
+        Dim tulos = Yksi("9900017-7")
+        Assert.Equal("Finvoice-tiedoston " & tulos(0) & " lähetys epäonnistui.", tulos(1))
     End Sub
 
     <Fact>

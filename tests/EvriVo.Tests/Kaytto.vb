@@ -115,13 +115,14 @@ Public MustInherit Class Kaytto
               End Function)
     End Sub
 
-    ' Reads every message box that opens into the list and answers it with the button given.
+    ' Reads every message box that opens into the list and answers it with the button given, or
+    ' OK where it has no such button.
     Protected Shared Function Viestit(Optional nappi As String = "OK") As List(Of String)
         Dim luetut As New List(Of String)
         Vahdi(Function(f)
                   If f.GetType().Name = "MessageBoxForm" Then
                       luetut.Add(CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
-                      Paina(f, nappi)
+                      Paina(f, If(f.Controls.OfType(Of Button).Any(Function(b) b.Text.Replace("&", "") = nappi), nappi, "OK"))
                   End If
                   Return False
               End Function)
