@@ -149,7 +149,7 @@ Partial Public Class frmPaaikkuna
     Private Async Sub ApixTestilahetys()
         Dim ohjelmaversio As String = "20171020"
         Dim siirtotunnus As String = "<TRANSFER_ID>"
-        Dim muuntaja As String = "<TRANSFER_KEY>"
+        Dim siirtoavain As String = "<TRANSFER_KEY>"
 
         Dim nowtimeOfInquiry As DateTime = Now
         Dim _vuosi As String = Format(Year(nowtimeOfInquiry), "0000")
@@ -170,7 +170,7 @@ Partial Public Class frmPaaikkuna
         Dim idq As String = "y-tunnus"
         Dim appID As String = "kayttaja@esimerkki.example"
 
-        Dim teksti As String = "Taldania+" + ohjelmaversio + "+" + siirtotunnus + "+" + _timeStampStringi + "+" + muuntaja
+        Dim teksti As String = "Taldania+" + ohjelmaversio + "+" + siirtotunnus + "+" + _timeStampStringi + "+" + siirtoavain
         bytes = globalit.Byteiksi(teksti)
         hash = dSHA256.ComputeHash(bytes)
         Dim hashoitu_teksti As String = globalit.Bytes_To_Hex(hash)
@@ -631,7 +631,7 @@ Partial Public Class frmPaaikkuna
 
         Cursor = Cursors.WaitCursor
 
-        Dim dSHA256_2 As System.Security.Cryptography.SHA256 = System.Security.Cryptography.SHA256.Create()
+        Dim dSHA256 As System.Security.Cryptography.SHA256 = System.Security.Cryptography.SHA256.Create()
 
         Dim palauteAnnettu As String = ""
 
@@ -651,12 +651,12 @@ Partial Public Class frmPaaikkuna
 
         Dim versionumero As String = "1.0"
         Dim siirtotunnus As String
-        Dim muuntaja As String
+        Dim siirtoavain As String
         Dim y As String = lstYtunnus.Text
         Dim tunnus As String = y.Split("/")(0).Trim
 
         siirtotunnus = LueTransferId(tunnus)
-        muuntaja = LueTransferKey(tunnus)
+        siirtoavain = LueTransferKey(tunnus)
 
         Dim nowtimeOfInquiry As DateTime = Now
         Dim _vuosi As String = Format(Year(nowtimeOfInquiry), "0000")
@@ -667,9 +667,9 @@ Partial Public Class frmPaaikkuna
         Dim _sekunti As String = Format(Second(nowtimeOfInquiry), "00")
         Dim _timeStampStringi As String = _vuosi & _kuukausi & _paivays & _tunti & _minuutti & _sekunti
 
-        _uusteksti2 = "Taldania+" + versionumero + "+" + siirtotunnus + "+" + _timeStampStringi + "+" + muuntaja
+        _uusteksti2 = "Taldania+" + versionumero + "+" + siirtotunnus + "+" + _timeStampStringi + "+" + siirtoavain
         b = globalit.Byteiksi(_uusteksti2)
-        hash = dSHA256_2.ComputeHash(b)
+        hash = dSHA256.ComputeHash(b)
         Dim hashoitu_teksti As String = globalit.Bytes_To_Hex(hash)
 
         Dim urlSendInvoice As String
@@ -886,11 +886,11 @@ Partial Public Class frmPaaikkuna
 
         Dim versio As String = "1.0"
         Dim siirtotunnus As String
-        Dim muuntaja As String
+        Dim siirtoavain As String
         Dim y As String = lstYtunnus.Text
         Dim tunnus As String = y.Split("/")(0).Trim
         siirtotunnus = LueTransferId(tunnus)
-        muuntaja = LueTransferKey(tunnus)
+        siirtoavain = LueTransferKey(tunnus)
 
         Dim nowtimeOfInquiry As DateTime = Now
         Dim _vuosi As String = Format(Year(nowtimeOfInquiry), "0000")
@@ -901,7 +901,7 @@ Partial Public Class frmPaaikkuna
         Dim _sekunti As String = Format(Second(nowtimeOfInquiry), "00")
         Dim _timeStampStringi As String = _vuosi & _kuukausi & _paivays & _tunti & _minuutti & _sekunti
 
-        Dim st As String = siirtotunnus + "+" + _timeStampStringi + "+" + muuntaja
+        Dim st As String = siirtotunnus + "+" + _timeStampStringi + "+" + siirtoavain
         Dim bytes() As Byte = globalit.Byteiksi(st)
         Dim hash() As Byte = dSHA256.ComputeHash(bytes)
 
@@ -936,19 +936,19 @@ Partial Public Class frmPaaikkuna
 
             Dim _id As String
             Dim _status As String
-            Dim _muuntaja As String
+            Dim _avain As String
             Dim _documentId As String
             Dim _senderName As String
             Dim _amountToPay As String
             Dim _dueDate As String
 
             ' Noudettujen laskujen sisältö kootaan yhdeksi dokumentiksi
-            Dim kansioRajattu As String = ""
+            Dim kokosisalto As String = ""
 
             For Each kaikkiRivit_kohtaRivi In kaikkiRivit
                 _id = ""
                 _status = ""
-                _muuntaja = ""
+                _avain = ""
                 _documentId = ""
                 _senderName = ""
                 _amountToPay = ""
@@ -964,7 +964,7 @@ Partial Public Class frmPaaikkuna
                         Case "StorageStatus"
                             _status = a.Value
                         Case "StorageKey"
-                            _muuntaja = a.Value
+                            _avain = a.Value
                         Case "DocumentID"
                             _documentId = a.Value
                         Case "SenderName"
@@ -976,7 +976,7 @@ Partial Public Class frmPaaikkuna
                     End Select
                 Next
 
-                If _id <> "" And _status <> "" And _muuntaja <> "" Then
+                If _id <> "" And _status <> "" And _avain <> "" Then
                     Dim _otetanTaskuun As Boolean = True
                     ' Onko laskun eräpäivä rajatulla aikavälillä?
                     If minimiAika <> "" And maksimiAika <> "" Then
@@ -1005,7 +1005,7 @@ Partial Public Class frmPaaikkuna
                         _sekunti = Format(Second(nowtimeOfInquiry), "00")
                         _timeStampStringi = _vuosi & _kuukausi & _paivays & _tunti & _minuutti & _sekunti
 
-                        st = _id + "+" + _timeStampStringi + "+" + _muuntaja
+                        st = _id + "+" + _timeStampStringi + "+" + _avain
 
                         bytes = globalit.Byteiksi(st)
                         hash = dSHA256.ComputeHash(bytes)
@@ -1030,13 +1030,13 @@ Partial Public Class frmPaaikkuna
                         request2.Method = System.Net.Http.HttpMethod.Get
 
                         Dim response2 = Await client2.SendAsync(request2)
-                        Dim responseBodyAsText2() As Byte = Await response2.Content.ReadAsByteArrayAsync()
+                        Dim responseBodyAsBytes2() As Byte = Await response2.Content.ReadAsByteArrayAsync()
                         client2.Dispose()
 
                         Dim _zipinnimi As String
                         _zipinnimi = "" & _documentId & "_" & _senderName & "_" & _dueDate & "_" & _amountToPay.Replace(".", ",") & ".zip"
                         _zipinnimi = TiedostonimenOsa(_zipinnimi)
-                        File.WriteAllBytes(globalit.AinHakesto() & globalit.gYmparisto & "\noudetut\" & _lahettajaKansio & "\" & _zipinnimi, responseBodyAsText2)
+                        File.WriteAllBytes(globalit.AinHakesto() & globalit.gYmparisto & "\noudetut\" & _lahettajaKansio & "\" & _zipinnimi, responseBodyAsBytes2)
 
                         ' Pura lasku ja lue invoice.xml:n sisältö merkkijonoon
                         Dim _tiedostonimi As String = globalit.AinHakesto() & globalit.gYmparisto & "\noudetut\" & _lahettajaKansio & "\" & _zipinnimi
@@ -1058,7 +1058,7 @@ Partial Public Class frmPaaikkuna
                         System.IO.Compression.ZipFile.ExtractToDirectory(_tiedostonimi, _kansio)
                         lblStatus.Text = "D9/Luetaan kokosisalto " & _kansio & "\invoice.xml"
 
-                        kansioRajattu = kansioRajattu & File.ReadAllText(_kansio & "\invoice.xml", System.Text.Encoding.GetEncoding(1252)).Replace("><", ">" & vbCrLf & "<")
+                        kokosisalto = kokosisalto & File.ReadAllText(_kansio & "\invoice.xml", System.Text.Encoding.GetEncoding(1252)).Replace("><", ">" & vbCrLf & "<")
                         lblStatus.Text = "D9/Luettu kokosisalto " & _kansio & "\invoice.xml"
 
                     End If
@@ -1066,7 +1066,7 @@ Partial Public Class frmPaaikkuna
                     ' Nollataan arvot, jotta niitä ei jää seuraavalle laskulle
                     _id = ""
                     _status = ""
-                    _muuntaja = ""
+                    _avain = ""
                     _documentId = ""
                     _senderName = ""
                     _amountToPay = ""
@@ -1075,7 +1075,7 @@ Partial Public Class frmPaaikkuna
 
             Next
 
-            File.WriteAllText(globalit.AinHakesto() & globalit.gYmparisto & "\noudetut\" & _lahettajaKansio & "\finvoice_" & _timeStampStringi & ".xml", kansioRajattu,
+            File.WriteAllText(globalit.AinHakesto() & globalit.gYmparisto & "\noudetut\" & _lahettajaKansio & "\finvoice_" & _timeStampStringi & ".xml", kokosisalto,
                               System.Text.Encoding.GetEncoding(1252))
             Process.Start(globalit.AinHakesto() & globalit.gYmparisto & "\noudetut\" & _lahettajaKansio & "\finvoice_" & _timeStampStringi & ".xml")
         End If

@@ -190,19 +190,19 @@ pielessa:
     Public Function fe_vainNumeroita(a As String) As Boolean
         ' varmistaa, että merkkijono on vain numeroista koostuva.
         ' Jos ei ole, niin kyyti tauolle?
-        Dim l_perkele As Boolean
+        Dim l_onko As Boolean
         For ii As Integer = 0 To a.Length - 1
             Select Case a.Substring(ii, 1)
                 Case "0", "1", "2", "3", "4", "5", "6", "7", "8", "9"
 
                 Case Else
-                    l_perkele = False
+                    l_onko = False
                     Exit For
             End Select
-            l_perkele = True
+            l_onko = True
         Next
 
-        Return l_perkele
+        Return l_onko
     End Function
     Public Function fe_pelkinNumeroin(a As String) As String
         ' jättää pois muut paitsi numerot

@@ -29,7 +29,7 @@ Namespace My
 
             Dim zipinnimi As String
 
-            Dim tekstirivi As String
+            Dim pdfpolku As String
             Dim zipnimi As String
 
             Dim rivilisays As String
@@ -119,10 +119,10 @@ Namespace My
                                 System.IO.Compression.ZipFile.CreateFromDirectory(liitehakemisto, zipinnimi)
                             End If
 
-                            tekstirivi = AinHakesto() & apix & "\" & ytunnus & "\" & laskunnro & "\" & laskunnro & ".pdf"
+                            pdfpolku = AinHakesto() & apix & "\" & ytunnus & "\" & laskunnro & "\" & laskunnro & ".pdf"
 
-                            If IO.File.Exists(tekstirivi) Then
-                                IO.File.Copy(tekstirivi, zipnimi & "\" & laskunnro & ".pdf")
+                            If IO.File.Exists(pdfpolku) Then
+                                IO.File.Copy(pdfpolku, zipnimi & "\" & laskunnro & ".pdf")
                             End If
 
                             ' Moves to this invoice's closing line so the next seller and number
