@@ -73,16 +73,13 @@ Partial Public Class frmPaaikkuna
         xml += "</Content>" & vbCrLf
         xml += "</Request>"
 
-        Dim osoite As String = urlRekisterointi
-        Dim sisalto As String = xml
-
-        Dim requestRekisterointi As System.Net.HttpWebRequest = System.Net.WebRequest.Create(osoite)
+        Dim requestRekisterointi As System.Net.HttpWebRequest = System.Net.WebRequest.Create(urlRekisterointi)
 
         requestRekisterointi.Method = "PUT"
 
         requestRekisterointi.ContentType = "text/xml"
 
-        Dim buffer() As Byte = System.Text.Encoding.UTF8.GetBytes(sisalto)
+        Dim buffer() As Byte = System.Text.Encoding.UTF8.GetBytes(xml)
 
         ' Specify the length of content to pass
         requestRekisterointi.ContentLength = buffer.Length
@@ -182,9 +179,7 @@ Partial Public Class frmPaaikkuna
             urlSendInvoice = "https://api.apix.fi/invoices?soft=Taldania&ver=" & ohjelmaversio & "&TraID=" & siirtotunnus & "&t=" & _timeStampStringi & "&d=SHA-256:" & hashoitu_teksti
         End If
 
-        Dim osoite As String = urlSendInvoice
-
-        Dim requestSendInvoice As System.Net.HttpWebRequest = System.Net.WebRequest.Create(osoite)
+        Dim requestSendInvoice As System.Net.HttpWebRequest = System.Net.WebRequest.Create(urlSendInvoice)
 
         requestSendInvoice.Method = "PUT"
 
@@ -293,7 +288,7 @@ Partial Public Class frmPaaikkuna
                 If saldo.Value = "90000" Then
                     MsgBox("Olet Apixin laskutusasiakas, joten" & vbCrLf & "et tarvitse verkkopostimerkkejä" & vbCrLf & "etkä niiden saldoa.")
                 Else
-                    MsgBox("Saldo = " & CStr(fe_yleisVal(saldo.Value)))
+                    MsgBox("Saldo = " & fe_yleisVal(saldo.Value))
                     cmdApixVerkkokauppa.Enabled = True
                 End If
             Else
@@ -884,7 +879,6 @@ Partial Public Class frmPaaikkuna
             gTesti = False
         End If
 
-        Dim versio As String = "1.0"
         Dim siirtotunnus As String
         Dim siirtoavain As String
         Dim y As String = lstYtunnus.Text
