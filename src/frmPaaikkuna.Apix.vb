@@ -353,7 +353,7 @@ Partial Public Class frmPaaikkuna
 
     Private Async Sub cmdApixLuoSiirtotunnukset_Click(sender As Object, e As EventArgs) Handles cmdNoudaTransferID.Click
         ' ****************************************************************************************
-        ' 2. Hae tunnistautumisen siirtotunnukset serveriltä ja kirjoita ne tiedostoon
+        ' Hae tunnistautumisen siirtotunnukset serveriltä ja kirjoita ne tiedostoon
         ' ****************************************************************************************
 
         frmKayttajatunnusJaSalasana.ShowDialog()
@@ -616,7 +616,7 @@ Partial Public Class frmPaaikkuna
 
     Private Async Sub cmdApixLahetaTiedosto_Click(sender As Object, e As EventArgs) Handles cmdLahetaInvoiceZIP.Click
         ' ********************************************************************************************
-        ' 3. Tiedoston lähetys (Verkkopostimerkki laitetaan tässä vaiheessa)
+        ' Tiedoston lähetys (Verkkopostimerkki laitetaan tässä vaiheessa)
         ' ********************************************************************************************
 
         If lstYtunnus.Text.Trim = "" Then

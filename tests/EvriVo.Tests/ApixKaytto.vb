@@ -29,7 +29,7 @@ Public MustInherit Class ApixKaytto
         MyBase.Dispose()
     End Sub
 
-    ' Job 5 as a user runs it: the dialog filled in and OK; waits for the company in the list
+    ' Adding a company as a user does it: the dialog filled in and OK; waits for the company in the list
     ' unless told not to.
     Protected Sub Lisaa(ikkuna As frmPaaikkuna, ytunnus As String, nimi As String, kayttaja As String, salasana As String, Optional listaan As Boolean = True)
         Dim etuliite = If(ikkuna.optTesti.Checked, "testi-", "")

@@ -1,9 +1,9 @@
-' Jobs 5, 6, 7, 9 and 10 of the main window against the Apix stand-in, as a user runs them.
+' The main window's Apix calls against the Apix stand-in, as a user runs them.
 Public Class ApixTests
     Inherits ApixKaytto
 
     <Fact>
-    Sub Job5_AddCompanyStoresItsTransferIdsAndName()
+    Sub AddCompanyStoresItsTransferIdsAndName()
         Ikkunassa(
             Sub(ikkuna)
                 Viestit()
@@ -24,7 +24,7 @@ Public Class ApixTests
     End Sub
 
     <Fact>
-    Sub Job5_AnErrorOrAnEmptyReplyWritesNoTransferIds()
+    Sub AnErrorOrAnEmptyReplyWritesNoTransferIds()
         Dim vapaa As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         vapaa.Start()
         Dim tyhja As New Net.HttpListener
@@ -53,7 +53,7 @@ Public Class ApixTests
     End Sub
 
     <Fact>
-    Sub Job6_Job7_BalanceEnablesTheShopOfItsEnvironment()
+    Sub BalanceEnablesTheShopOfItsEnvironment()
         Dim luetut As List(Of String) = Nothing
         Ikkunassa(
             Sub(ikkuna)
@@ -87,7 +87,7 @@ Public Class ApixTests
     End Sub
 
     <Fact>
-    Sub Job9_SendReportsEachInvoiceAndTakesAStampEach()
+    Sub SendReportsEachInvoiceAndTakesAStampEach()
         Tee("9900019-9.idt", "tuntematon" & vbLf & "avain" & vbLf & "tunnus")
         Dim luetut As List(Of String) = Nothing
         Ikkunassa(
@@ -113,7 +113,7 @@ Public Class ApixTests
     End Sub
 
     <Fact>
-    Sub Job10_ReceiveFetchesNewOrAllInvoicesWithinTheDueDates()
+    Sub ReceiveFetchesNewOrAllInvoicesWithinTheDueDates()
         Dim noudetut = Hakemisto & "tuotanto/noudetut/Ostaja Oy_9900012-2/"
         Poista(noudetut)
         Ikkunassa(

@@ -1,4 +1,4 @@
-' Job 11: EvriVo started by another program to send a batch, and the rules of that start.
+' EvriVo started by another program to send a batch, and the rules of that start.
 Public Class KaynnistysTests
     Inherits ApixKaytto
 
@@ -30,7 +30,7 @@ Public Class KaynnistysTests
     End Function
 
     <Fact>
-    Sub Job11_SendsTheBatchWithItsAttachmentsAndEnds()
+    Sub SendsTheBatchWithItsAttachmentsAndEnds()
         Dim tulos = Laheta("isannointi", "WV")
         Assert.Equal(1, Text.RegularExpressions.Regex.Matches(tulos(0), "<InvoiceUrlText>file://liite9201.zip</InvoiceUrlText>").Count)
         Assert.Equal(1, Text.RegularExpressions.Regex.Matches(tulos(0), "APIX_ATTACHMENT").Count)
@@ -55,7 +55,7 @@ Public Class KaynnistysTests
     End Function
 
     <Fact>
-    Sub Job11_UnregisteredSellerOrFailedSendIsToldInTheReply()
+    Sub UnregisteredSellerOrFailedSendIsToldInTheReply()
         Assert.Equal("Y-tunnusta 9900018-8 ei ole rekisteröity Asteriin ja/tai Apixiin testipuolelle!", Yksi("9900018-8")(1))
         Tee("testi-9900017-7.idt", "tuntematon" & vbLf & "avain" & vbLf & "tunnus")
         Dim tulos = Yksi("9900017-7")

@@ -1,4 +1,4 @@
-' Jobs 1 to 4 and 8 of the main window, as a user runs them.
+' The main window's company list, environments, web pages and file choice, as a user runs them.
 Public Class PaaikkunaTests
     Inherits Kaytto
 
@@ -14,7 +14,7 @@ Public Class PaaikkunaTests
     End Function
 
     <Fact>
-    Sub Job1_StartListsProductionCompaniesWithTheirNames()
+    Sub StartListsProductionCompaniesWithTheirNames()
         Ikkunassa(
             Sub(ikkuna)
                 Assert.True(ikkuna.optTuotanto.Checked)
@@ -25,7 +25,7 @@ Public Class PaaikkunaTests
     End Sub
 
     <Fact>
-    Sub Job2_SwitchingEnvironmentRefillsTheList()
+    Sub SwitchingEnvironmentRefillsTheList()
         Ikkunassa(
             Sub(ikkuna)
                 ikkuna.optTesti.PerformClick()
@@ -38,7 +38,7 @@ Public Class PaaikkunaTests
     End Sub
 
     <Fact>
-    Sub Job3_Job4_PresentationAndRegistrationOpenTheirPages()
+    Sub PresentationAndRegistrationOpenTheirPages()
         Ikkunassa(
             Sub(ikkuna)
                 ikkuna.cmdApixLahetaEsittely.PerformClick()
@@ -54,7 +54,7 @@ Public Class PaaikkunaTests
     End Sub
 
     <Fact>
-    Sub Job8_BrowsePutsTheChosenFileIntoTheTextBox()
+    Sub BrowsePutsTheChosenFileIntoTheTextBox()
         Dim valittu = Tee(Path.Combine(Path.GetTempPath(), "evrivo-laskut.zip"), "zip")
         Ikkunassa(
             Sub(ikkuna)
